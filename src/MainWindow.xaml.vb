@@ -145,8 +145,8 @@ Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Returns the form to its empty state between parts: labels blanked, lists emptied, and text
-    ''' boxes emptied and hidden.
+    ''' Returns the form to its empty state between parts: labels blanked, lists emptied and hidden,
+    ''' and text boxes emptied, hidden and enabled again after Fonts.
     ''' </summary>
     Sub ClearItems()
         'Hide all
@@ -193,7 +193,16 @@ Public Class MainWindow
         CB2.Visibility = Visibility.Hidden
         CB3.Visibility = Visibility.Hidden
         CB4.Visibility = Visibility.Hidden
+        CB5.Visibility = Visibility.Hidden
+        CB6.Visibility = Visibility.Hidden
+        CB7.Visibility = Visibility.Hidden
+        CB8.Visibility = Visibility.Hidden
+        CB9.Visibility = Visibility.Hidden
+        CB10.Visibility = Visibility.Hidden
+        CB11.Visibility = Visibility.Hidden
         Cb12.Visibility = Visibility.Hidden
+        TB2.IsEnabled = True
+        TB3.IsEnabled = True
 
         TB5.Visibility = Visibility.Hidden
         TB6.Visibility = Visibility.Hidden
