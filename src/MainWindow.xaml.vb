@@ -1048,7 +1048,7 @@ Public Class MainWindow
     ''' Writes one Include for each font box whose entry is not blank, in box order from CB4 to
     ''' CB11, then the main library include last. Paths use the fixed relative prefix
     ''' TftLib\Fonts\SND\, independent of the working directory used when reading the files.
-    ''' Chr(&amp;H22) is the double quote placed around each path.
+    ''' ControlChars.Quote is the double quote placed around each path.
     ''' </summary>
     Sub AddFont()
         Dim StLine As String
@@ -1075,40 +1075,40 @@ Public Class MainWindow
         ' An unselected box and the blank entry both compare equal to "", so neither writes an
         ' Include.
         If CB4.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB4.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB4.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         If CB5.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB5.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB5.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         If CB6.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB6.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB6.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         If CB7.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB7.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB7.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         If CB8.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB8.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB8.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         If CB9.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB9.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB9.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         If CB10.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB10.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB10.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         If CB11.SelectedItem <> "" Then
-            StLine = StLine & "Include                      " & Chr(&H22) & "TftLib\Fonts\SND\" & CB11.SelectedItem & Chr(&H22) & vbCrLf
+            StLine = StLine & "Include                      " & ControlChars.Quote & "TftLib\Fonts\SND\" & CB11.SelectedItem & ControlChars.Quote & vbCrLf
         End If
 
         ' A blank line separates the font includes from the library include, which is always
         ' written, even with no fonts chosen.
-        StLine = StLine + vbCrLf + "Include                      " + Chr(&H22) + "TftLib\TFT_Graphic_Lib.Inc" + Chr(&H22) + vbCrLf
+        StLine = StLine + vbCrLf + "Include                      " + ControlChars.Quote + "TftLib\TFT_Graphic_Lib.Inc" + ControlChars.Quote + vbCrLf
 
         StLine = StLine + vbCrLf
 
