@@ -944,9 +944,7 @@ Public Class MainWindow
         StLine = "'================ SD CARD ================" + vbCrLf
 
         ' SDCardUsed is always 1 once this block is added.
-        x = "1"
-
-        StLine = StLine + "$define SDCardUsed           " + x + vbCrLf
+        StLine = StLine + "$define SDCardUsed           1" + vbCrLf
 
         If CB1.SelectedIndex > -1 Then
 
