@@ -1046,7 +1046,6 @@ Public Class MainWindow
     ''' Writes one Include for each font box whose entry is not blank, in box order from CB4 to
     ''' CB11, then the main library include last. Paths use the fixed relative prefix
     ''' TftLib\Fonts\SND\, independent of the working directory used when reading the files.
-    ''' ControlChars.Quote is the double quote placed around each path.
     ''' </summary>
     Sub AddFont()
         Dim StLine As String
